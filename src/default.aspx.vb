@@ -6,7 +6,7 @@
 ' while reading messages and fetching reports split the provider's reply on the caret character.
 ' Any run-time error jumps to one handler that writes only the error description.
 Namespace ASP
-Public Class [default_aspx]
+Public Class default_aspx
     Inherits System.Web.UI.Page
 
     ''' <summary>
@@ -32,7 +32,7 @@ Public Class [default_aspx]
                     ' below skips the blank middle entry, so two sends are made.
                     Dim destinations As String() = Request.Params("destination").Split(",")
                     If destinations.Length > 0 Then
-                        For i = 0 To destinations.Length - 1 Step 1
+                        For i = 0 To destinations.Length - 1
                             If destinations(i).Trim().Length > 0 Then
                                 Response.Write("gateway sending message to " & Server.HtmlEncode(destinations(i).Trim) & " useing netshell server")
                                 Response.Write("<br>")
@@ -49,7 +49,7 @@ Public Class [default_aspx]
                     Dim serviceNeXT As New service.starlink.ServiceNeXT()
                     Dim destinations As String() = Request.Params("destination").Split(",")
                     If destinations.Length > 0 Then
-                        For i = 0 To destinations.Length - 1 Step 1
+                        For i = 0 To destinations.Length - 1
                             If destinations(i).Trim().Length > 0 Then
                                 Response.Write("gateway sending message to " & Server.HtmlEncode(destinations(i).Trim) & " useing starlink server")
                                 Response.Write("<br>")
@@ -78,7 +78,7 @@ Public Class [default_aspx]
                     ' skipped, so two lines are written.
                     Dim messages As String() = result.Split("^")
                     If messages.Length > 0 Then
-                        For i = 0 To messages.Length - 1 Step 1
+                        For i = 0 To messages.Length - 1
                             If messages(i).Trim().Length > 0 Then
                                 Response.Write(Server.HtmlEncode(messages(i).Trim))
                                 Response.Write("<br>")
@@ -90,7 +90,7 @@ Public Class [default_aspx]
                     Dim result = serviceNeXT.Read(Request.Params("user"), Request.Params("pass"))
                     Dim messages As String() = result.Split("^")
                     If messages.Length > 0 Then
-                        For i = 0 To messages.Length - 1 Step 1
+                        For i = 0 To messages.Length - 1
                             If messages(i).Trim().Length > 0 Then
                                 Response.Write(Server.HtmlEncode(messages(i).Trim))
                                 Response.Write("<br>")
@@ -136,7 +136,7 @@ Public Class [default_aspx]
                     ' same trimming and blank-skipping.
                     Dim reports As String() = result.Split("^")
                     If reports.Length > 0 Then
-                        For i = 0 To reports.Length - 1 Step 1
+                        For i = 0 To reports.Length - 1
                             If reports(i).Trim().Length > 0 Then
                                 Response.Write(Server.HtmlEncode(reports(i).Trim))
                                 Response.Write("<br>")
@@ -148,7 +148,7 @@ Public Class [default_aspx]
                     Dim result = serviceNeXT.AccountReports(Request.Params("user"), Request.Params("pass"))
                     Dim reports As String() = result.Split("^")
                     If reports.Length > 0 Then
-                        For i = 0 To reports.Length - 1 Step 1
+                        For i = 0 To reports.Length - 1
                             If reports(i).Trim().Length > 0 Then
                                 Response.Write(Server.HtmlEncode(reports(i).Trim))
                                 Response.Write("<br>")
